@@ -12,25 +12,6 @@ using System.Text;
 
 internal static class Program
 {
-    [DllImport("crypt32.dll", SetLastError = true, CharSet = CharSet.Unicode)]
-    private static extern bool CryptUnprotectData(
-        ref DATA_BLOB pDataIn,
-        string szDataDescr,
-        IntPtr pOptionalEntropy,
-        IntPtr pvReserved,
-        IntPtr pPromptStruct,
-        int dwFlags,
-        ref DATA_BLOB pDataOut);
-
-    [DllImport("kernel32.dll", SetLastError = true)]
-    private static extern IntPtr LocalFree(IntPtr hMem);
-
-    private struct DATA_BLOB
-    {
-        public int cbData;
-        public IntPtr pbData;
-    }
-
     private static int Main(string[] args)
     {
         try
@@ -38,19 +19,15 @@ internal static class Program
             var options = ParseArgs(args);
             var url = options.ContainsKey("url") ? options["url"] : "https://prewww1.aeat.es/wlpl/TIKE-CONT/ws/SistemaFacturacion/VerifactuSOAP";
             var transport = options.ContainsKey("transport") ? options["transport"] : "webrequest";
-            var method = options.ContainsKey("method") ? options["method"] : "GET";
-            var body = options.ContainsKey("body") ? options["body"] : "";
+            var method = options.ContainsKey("method") ? options["method"] : (options.ContainsKey("request") ? "POST" : "GET");
+            var body = options.ContainsKey("body") ? options["body"] : (options.ContainsKey("request") ? options["request"] : "");
             var ua = options.ContainsKey("user-agent") ? options["user-agent"] : "";
             var accept = options.ContainsKey("accept") ? options["accept"] : "";
             var close = options.ContainsKey("close");
             var auth = !options.ContainsKey("no-cert");
             var cryptDb = options.ContainsKey("crypt-db")
                 ? options["crypt-db"]
-                : Path.Combine(
-                    Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData),
-                    "Print2Veri",
-                    "Crypt",
-                    "crypt.sqlite");
+                : CertLoader.DefaultCryptDb;
             var cif = options.ContainsKey("cif") ? options["cif"] : "B00000000";
             var flags = options.ContainsKey("flags") ? options["flags"] : "user";
             var tls = options.ContainsKey("tls") ? options["tls"].Trim().ToLowerInvariant() : "12";
@@ -63,19 +40,24 @@ internal static class Program
             X509Certificate2 cert = null;
             if (auth)
             {
-                cert = LoadCertificateFromCryptDb(cryptDb, cif, flags);
+                cert = CertLoader.LoadCertificateFromCryptDb(cryptDb, cif, flags);
                 Console.Error.WriteLine("CERT=" + cert.Subject);
                 Console.Error.WriteLine("THUMB=" + cert.Thumbprint + " HasPrivateKey=" + cert.HasPrivateKey + " NotAfter=" + cert.NotAfter.ToString("O"));
             }
             Console.Error.WriteLine("TLS=" + tls + " SecurityProtocol=" + ServicePointManager.SecurityProtocol + " noProxy=" + noProxy);
 
+            string responseBody;
             if (transport.Equals("httpclient", StringComparison.OrdinalIgnoreCase))
             {
-                SendHttpClient(url, method, body, cert, ua, accept, close, tls, noProxy);
+                responseBody = SendHttpClient(url, method, body, cert, ua, accept, close, tls, noProxy);
             }
             else
             {
-                SendWebRequest(url, method, body, cert, ua, accept, close, noProxy);
+                responseBody = SendWebRequest(url, method, body, cert, ua, accept, close, noProxy);
+            }
+            if (options.ContainsKey("response"))
+            {
+                File.WriteAllText(options["response"], responseBody, new UTF8Encoding(false));
             }
 
             return 0;
@@ -91,7 +73,7 @@ internal static class Program
         }
     }
 
-    private static void SendHttpClient(string url, string method, string bodyPath, X509Certificate2 cert, string userAgent, string accept, bool close, string tls, bool noProxy)
+    private static string SendHttpClient(string url, string method, string bodyPath, X509Certificate2 cert, string userAgent, string accept, bool close, string tls, bool noProxy)
     {
         using (var handler = new HttpClientHandler())
         {
@@ -133,12 +115,13 @@ internal static class Program
                     Console.WriteLine("STATUS=" + (int)resp.StatusCode);
                     Console.WriteLine("REASON=" + resp.ReasonPhrase);
                     Console.WriteLine("BODY_HEAD=" + Head(responseBody));
+                    return responseBody;
                 }
             }
         }
     }
 
-    private static void SendWebRequest(string url, string method, string bodyPath, X509Certificate2 cert, string userAgent, string accept, bool close, bool noProxy)
+    private static string SendWebRequest(string url, string method, string bodyPath, X509Certificate2 cert, string userAgent, string accept, bool close, bool noProxy)
     {
         var request = (HttpWebRequest)WebRequest.Create(url);
         if (noProxy)
@@ -189,6 +172,7 @@ internal static class Program
             Console.WriteLine("STATUS=" + (int)resp.StatusCode);
             Console.WriteLine("REASON=" + resp.StatusDescription);
             Console.WriteLine("BODY_HEAD=" + Head(responseBody));
+            return responseBody;
         }
     }
 
@@ -235,7 +219,61 @@ internal static class Program
         }
     }
 
-    private static X509Certificate2 LoadCertificateFromCryptDb(string dbPath, string cif, string flagsName)
+    private static Dictionary<string, string> ParseArgs(string[] args)
+    {
+        var result = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
+        for (var i = 0; i < args.Length; i++)
+        {
+            if (args[i].StartsWith("--"))
+            {
+                var k = args[i].Substring(2);
+                var v = "true";
+                if (i + 1 < args.Length && !args[i + 1].StartsWith("--"))
+                {
+                    v = args[++i];
+                }
+                result[k] = v;
+            }
+        }
+        return result;
+    }
+}
+
+/// <summary>Loads the client certificate that the crypt database holds for a CIF; Listener2v uses it too.</summary>
+public static class CertLoader
+{
+    [DllImport("crypt32.dll", SetLastError = true, CharSet = CharSet.Unicode)]
+    private static extern bool CryptUnprotectData(
+        ref DATA_BLOB pDataIn,
+        string szDataDescr,
+        IntPtr pOptionalEntropy,
+        IntPtr pvReserved,
+        IntPtr pPromptStruct,
+        int dwFlags,
+        ref DATA_BLOB pDataOut);
+
+    [DllImport("kernel32.dll", SetLastError = true)]
+    private static extern IntPtr LocalFree(IntPtr hMem);
+
+    private struct DATA_BLOB
+    {
+        public int cbData;
+        public IntPtr pbData;
+    }
+
+    internal static readonly string DefaultCryptDb = Path.Combine(
+        Environment.GetFolderPath(Environment.SpecialFolder.ApplicationData),
+        "Print2Veri",
+        "Crypt",
+        "crypt.sqlite");
+
+    /// <summary>Returns null when the database holds no certificate for the CIF; an empty cryptDb means the default one.</summary>
+    public static X509Certificate2 LoadClientCertificateFromCryptDb(string cif, string cryptDb)
+    {
+        return LoadCertificateFromCryptDb(string.IsNullOrWhiteSpace(cryptDb) ? DefaultCryptDb : cryptDb, cif, "user");
+    }
+
+    internal static X509Certificate2 LoadCertificateFromCryptDb(string dbPath, string cif, string flagsName)
     {
         byte[] encrypted;
         using (var conn = new SQLiteConnection("Data Source=" + dbPath + ";Version=3;Read Only=True;"))
@@ -246,6 +284,10 @@ internal static class Program
                 cmd.Parameters.AddWithValue("@cif", cif);
                 encrypted = (byte[])cmd.ExecuteScalar();
             }
+        }
+        if (encrypted == null)
+        {
+            return null;
         }
 
         var unprot = DpapiUnprotect(encrypted);
@@ -304,22 +346,4 @@ internal static class Program
         }
     }
 
-    private static Dictionary<string, string> ParseArgs(string[] args)
-    {
-        var result = new Dictionary<string, string>(StringComparer.OrdinalIgnoreCase);
-        for (var i = 0; i < args.Length; i++)
-        {
-            if (args[i].StartsWith("--"))
-            {
-                var k = args[i].Substring(2);
-                var v = "true";
-                if (i + 1 < args.Length && !args[i + 1].StartsWith("--"))
-                {
-                    v = args[++i];
-                }
-                result[k] = v;
-            }
-        }
-        return result;
-    }
 }

@@ -19,7 +19,7 @@ Module DemoAlta
         Dim Alta = consultedAlta
 
         ' This runs before the JSON dump, so a failure here stops everything after it.
-        Call MakeXMLFile(Alta)
+        Call utils.MakeXMLFile(Alta)
 
         ' ——— Vuelca a JSON y devuelve XML de operación ———
         Console.WriteLine(JsonSerializer.Serialize(Alta, New JsonSerializerOptions With {

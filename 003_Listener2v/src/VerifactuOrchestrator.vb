@@ -23,12 +23,15 @@ Module VerifactuOrchestrator
         Dim args = Environment.GetCommandLineArgs()
 
         Dim showConsole As Boolean = False
-        ' Index 0 holds the executable path, so the scan starts at 1. The switch matches
+        Dim startMode As String = Nothing
+        ' Index 0 holds the executable path, so the scan starts at 1. The switches match
         ' case-insensitively.
         For i As Integer = 1 To args.Length - 1
             If String.Equals(args(i), "/console", StringComparison.OrdinalIgnoreCase) Then
                 showConsole = True
-                Exit For
+            ElseIf String.Equals(args(i), "/export", StringComparison.OrdinalIgnoreCase) OrElse
+                   String.Equals(args(i), "/consultas", StringComparison.OrdinalIgnoreCase) Then
+                startMode = args(i).ToLowerInvariant()
             End If
         Next
 
@@ -48,7 +51,14 @@ Module VerifactuOrchestrator
         End If
 
         ' Blocks on the async pipeline because Main itself is synchronous.
-        RunAsync().GetAwaiter().GetResult()
+        If startMode = "/export" Then
+            ExportAllXmlAsync().GetAwaiter().GetResult()
+        ElseIf startMode = "/consultas" Then
+            Dim consultedAlta = dbUtils.ConsultasFacturas()
+            If consultedAlta IsNot Nothing Then DemoAlta.GenerarAltaYGuardar(consultedAlta)
+        Else
+            RunAsync().GetAwaiter().GetResult()
+        End If
     End Sub
 
     Private Sub DumpAndTestConnection()
@@ -744,7 +754,7 @@ Module VerifactuOrchestrator
         Net.ServicePointManager.SecurityProtocol = CType(15360, Net.SecurityProtocolType) ' TLS1.2 = 3072, TLS1.3 = 12288
 
         Dim handler = New HttpClientHandler With {
-            .SslProtocols = CType(15360, Security.Authentication.SslProtocols),
+            .SslProtocols = CType(15360, System.Security.Authentication.SslProtocols),
             .ClientCertificateOptions = ClientCertificateOption.Manual
         }
         handler.ClientCertificates.Add(_cert)

@@ -525,7 +525,7 @@ WHERE   registro_factura_ref.registro_id = @id;", conn)
                 Dim gid As Guid
                 If Not Guid.TryParse(valor, gid) Then Return Nothing
                 where = "AND id = @val"
-                p = New SQLiteParameter("@val", DbType.Guid) With {.Value = gid}
+                p = New SQLiteParameter("@val", DbType.String) With {.Value = gid.ToString("D")}
 
             Case "serie"
                 where = "AND num_serie_factura = @val"

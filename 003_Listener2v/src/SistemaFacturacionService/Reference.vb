@@ -647,4 +647,497 @@ Namespace SistemaFacturacionService
         End Sub
     End Class
     
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/RespuestaConsultaLR.xsd")>  _
+    Public Class RespuestaDatosRegistroFacturacionType
+        Inherits Object
+        Implements System.ComponentModel.INotifyPropertyChanged
+        
+        Private nombreRazonEmisorField As String
+        
+        Private tipoFacturaField As String
+        
+        Private importeRectificacionField As DesgloseRectificacionType
+        
+        Private descripcionOperacionField As String
+        
+        Private desgloseField As DetalleType()
+        
+        Private cuotaTotalField As String
+        
+        Private importeTotalField As String
+        
+        Private encadenamientoField As RespuestaDatosRegistroFacturacionTypeEncadenamiento
+        
+        Private fechaHoraHusoGenRegistroField As String
+        
+        Private huellaField As String
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=0)>  _
+        Public Property NombreRazonEmisor() As String
+            Get
+                Return Me.nombreRazonEmisorField
+            End Get
+            Set
+                Me.nombreRazonEmisorField = value
+                Me.RaisePropertyChanged("NombreRazonEmisor")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=1)>  _
+        Public Property TipoFactura() As String
+            Get
+                Return Me.tipoFacturaField
+            End Get
+            Set
+                Me.tipoFacturaField = value
+                Me.RaisePropertyChanged("TipoFactura")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=2)>  _
+        Public Property ImporteRectificacion() As DesgloseRectificacionType
+            Get
+                Return Me.importeRectificacionField
+            End Get
+            Set
+                Me.importeRectificacionField = value
+                Me.RaisePropertyChanged("ImporteRectificacion")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=3)>  _
+        Public Property DescripcionOperacion() As String
+            Get
+                Return Me.descripcionOperacionField
+            End Get
+            Set
+                Me.descripcionOperacionField = value
+                Me.RaisePropertyChanged("DescripcionOperacion")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlArrayAttribute(Order:=4),  _
+         System.Xml.Serialization.XmlArrayItemAttribute("DetalleDesglose", [Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat/tike/cont/ws/SuministroInformacion.xsd", IsNullable:=false)>  _
+        Public Property Desglose() As DetalleType()
+            Get
+                Return Me.desgloseField
+            End Get
+            Set
+                Me.desgloseField = value
+                Me.RaisePropertyChanged("Desglose")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=5)>  _
+        Public Property CuotaTotal() As String
+            Get
+                Return Me.cuotaTotalField
+            End Get
+            Set
+                Me.cuotaTotalField = value
+                Me.RaisePropertyChanged("CuotaTotal")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=6)>  _
+        Public Property ImporteTotal() As String
+            Get
+                Return Me.importeTotalField
+            End Get
+            Set
+                Me.importeTotalField = value
+                Me.RaisePropertyChanged("ImporteTotal")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=7)>  _
+        Public Property Encadenamiento() As RespuestaDatosRegistroFacturacionTypeEncadenamiento
+            Get
+                Return Me.encadenamientoField
+            End Get
+            Set
+                Me.encadenamientoField = value
+                Me.RaisePropertyChanged("Encadenamiento")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=8)>  _
+        Public Property FechaHoraHusoGenRegistro() As String
+            Get
+                Return Me.fechaHoraHusoGenRegistroField
+            End Get
+            Set
+                Me.fechaHoraHusoGenRegistroField = value
+                Me.RaisePropertyChanged("FechaHoraHusoGenRegistro")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=9)>  _
+        Public Property Huella() As String
+            Get
+                Return Me.huellaField
+            End Get
+            Set
+                Me.huellaField = value
+                Me.RaisePropertyChanged("Huella")
+            End Set
+        End Property
+        
+        Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
+        
+        Protected Sub RaisePropertyChanged(ByVal propertyName As String)
+            RaiseEvent PropertyChanged(Me, New System.ComponentModel.PropertyChangedEventArgs(propertyName))
+        End Sub
+    End Class
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/SuministroInformacion.xsd")>  _
+    Public Class DatosPresentacion2Type
+        Inherits Object
+        Implements System.ComponentModel.INotifyPropertyChanged
+        
+        Private nIFPresentadorField As String
+        
+        Private timestampPresentacionField As String
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=0)>  _
+        Public Property NIFPresentador() As String
+            Get
+                Return Me.nIFPresentadorField
+            End Get
+            Set
+                Me.nIFPresentadorField = value
+                Me.RaisePropertyChanged("NIFPresentador")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=1)>  _
+        Public Property TimestampPresentacion() As String
+            Get
+                Return Me.timestampPresentacionField
+            End Get
+            Set
+                Me.timestampPresentacionField = value
+                Me.RaisePropertyChanged("TimestampPresentacion")
+            End Set
+        End Property
+        
+        Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
+        
+        Protected Sub RaisePropertyChanged(ByVal propertyName As String)
+            RaiseEvent PropertyChanged(Me, New System.ComponentModel.PropertyChangedEventArgs(propertyName))
+        End Sub
+    End Class
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/RespuestaConsultaLR.xsd")>  _
+    Public Class EstadoRegFactuType
+        Inherits Object
+        Implements System.ComponentModel.INotifyPropertyChanged
+        
+        Private estadoRegistroField As String
+        
+        Private codigoErrorRegistroField As String
+        
+        Private descripcionErrorRegistroField As String
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=0)>  _
+        Public Property EstadoRegistro() As String
+            Get
+                Return Me.estadoRegistroField
+            End Get
+            Set
+                Me.estadoRegistroField = value
+                Me.RaisePropertyChanged("EstadoRegistro")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=1)>  _
+        Public Property CodigoErrorRegistro() As String
+            Get
+                Return Me.codigoErrorRegistroField
+            End Get
+            Set
+                Me.codigoErrorRegistroField = value
+                Me.RaisePropertyChanged("CodigoErrorRegistro")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=2)>  _
+        Public Property DescripcionErrorRegistro() As String
+            Get
+                Return Me.descripcionErrorRegistroField
+            End Get
+            Set
+                Me.descripcionErrorRegistroField = value
+                Me.RaisePropertyChanged("DescripcionErrorRegistro")
+            End Set
+        End Property
+        
+        Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
+        
+        Protected Sub RaisePropertyChanged(ByVal propertyName As String)
+            RaiseEvent PropertyChanged(Me, New System.ComponentModel.PropertyChangedEventArgs(propertyName))
+        End Sub
+    End Class
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/SuministroInformacion.xsd")>  _
+    Public Class PersonaFisicaJuridicaESType
+        Inherits Object
+        Implements System.ComponentModel.INotifyPropertyChanged
+        
+        Private nombreRazonField As String
+        
+        Private nIFField As String
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=0)>  _
+        Public Property NombreRazon() As String
+            Get
+                Return Me.nombreRazonField
+            End Get
+            Set
+                Me.nombreRazonField = value
+                Me.RaisePropertyChanged("NombreRazon")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=1)>  _
+        Public Property NIF() As String
+            Get
+                Return Me.nIFField
+            End Get
+            Set
+                Me.nIFField = value
+                Me.RaisePropertyChanged("NIF")
+            End Set
+        End Property
+        
+        Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
+        
+        Protected Sub RaisePropertyChanged(ByVal propertyName As String)
+            RaiseEvent PropertyChanged(Me, New System.ComponentModel.PropertyChangedEventArgs(propertyName))
+        End Sub
+    End Class
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Diagnostics.DebuggerStepThroughAttribute(),  _
+     System.ComponentModel.DesignerCategoryAttribute("code"),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/SuministroInformacion.xsd")>  _
+    Public Class IDOtroType
+        Inherits Object
+        Implements System.ComponentModel.INotifyPropertyChanged
+        
+        Private codigoPaisField As CountryType2
+        
+        Private iDTypeField As PersonaFisicaJuridicaIDTypeType
+        
+        Private iDField As String
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=0)>  _
+        Public Property CodigoPais() As CountryType2
+            Get
+                Return Me.codigoPaisField
+            End Get
+            Set
+                Me.codigoPaisField = value
+                Me.RaisePropertyChanged("CodigoPais")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=1)>  _
+        Public Property IDType() As PersonaFisicaJuridicaIDTypeType
+            Get
+                Return Me.iDTypeField
+            End Get
+            Set
+                Me.iDTypeField = value
+                Me.RaisePropertyChanged("IDType")
+            End Set
+        End Property
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlElementAttribute(Order:=2)>  _
+        Public Property ID() As String
+            Get
+                Return Me.iDField
+            End Get
+            Set
+                Me.iDField = value
+                Me.RaisePropertyChanged("ID")
+            End Set
+        End Property
+        
+        Public Event PropertyChanged As System.ComponentModel.PropertyChangedEventHandler Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
+        
+        Protected Sub RaisePropertyChanged(ByVal propertyName As String)
+            RaiseEvent PropertyChanged(Me, New System.ComponentModel.PropertyChangedEventArgs(propertyName))
+        End Sub
+    End Class
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/SuministroInformacion.xsd")>  _
+    Public Enum VersionType
+        
+        '''<remarks/>
+        <System.Xml.Serialization.XmlEnumAttribute("1.0")>  _
+        Item10
+    End Enum
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/SuministroInformacion.xsd")>  _
+    Public Enum IndicadorRepresentanteType
+        
+        '''<remarks/>
+        S
+    End Enum
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/ConsultaLR.xsd")>  _
+    Public Enum MostrarNombreRazonEmisorType
+        
+        '''<remarks/>
+        S
+        
+        '''<remarks/>
+        N
+    End Enum
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/SuministroInformacion.xsd")>  _
+    Public Enum CalificacionOperacionType
+        
+        '''<remarks/>
+        S1
+        
+        '''<remarks/>
+        S2
+        
+        '''<remarks/>
+        N1
+        
+        '''<remarks/>
+        N2
+    End Enum
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/SuministroInformacion.xsd")>  _
+    Public Enum OperacionExentaType
+        
+        '''<remarks/>
+        E1
+        
+        '''<remarks/>
+        E2
+        
+        '''<remarks/>
+        E3
+        
+        '''<remarks/>
+        E4
+        
+        '''<remarks/>
+        E5
+        
+        '''<remarks/>
+        E6
+    End Enum
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/SuministroInformacion.xsd")>  _
+    Public Enum PrimerRegistroCadenaType
+        
+        '''<remarks/>
+        S
+    End Enum
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/RespuestaConsultaLR.xsd")>  _
+    Public Enum IndicadorPaginacionType
+        
+        '''<remarks/>
+        S
+        
+        '''<remarks/>
+        N
+    End Enum
+    
+    '''<remarks/>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Xml", "4.8.9037.0"),  _
+     System.SerializableAttribute(),  _
+     System.Xml.Serialization.XmlTypeAttribute([Namespace]:="https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat"& _ 
+        "/tike/cont/ws/RespuestaConsultaLR.xsd")>  _
+    Public Enum ResultadoConsultaType
+        
+        '''<remarks/>
+        ConDatos
+        
+        '''<remarks/>
+        SinDatos
+    End Enum
+    
 End Namespace

@@ -1,0 +1,1 @@
+CREATE TABLE companyDetails (cif TEXT PRIMARY KEY, cert_blob BLOB NOT NULL);
