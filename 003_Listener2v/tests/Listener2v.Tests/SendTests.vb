@@ -5,10 +5,12 @@ Public Class SendTests
     Public Sub PendingInvoicesAreSentOnceAndTheirAnswersStored()
         Dim w As New Workspace()
         Dim day = Date.Today.AddDays(-3)
-        w.AddInvoice("OK", day, "F1", "12345678Z")
+        Dim done = w.AddInvoice("DONE", day.AddDays(-1), "F1", "12345678Z", respuesta:=0)
+        Dim ok = w.AddInvoice("OK", day, "F1", "12345678Z")
+        w.Exec("UPDATE registro_facturacion SET registro_anterior_id = @p0, huella_registro_anterior = @p1 WHERE id = @p2",
+               done.ToString("D"), New String("a"c, 64), ok.ToString("D"))
         w.AddInvoice("BADNIF", day, "F1", "12345678A")
         w.AddInvoice("TICKET", day, "F2")
-        w.AddInvoice("DONE", day, "F1", "12345678Z", respuesta:=0)
 
         Dim output = w.Run("", "/console")
         Assert.Contains("Se encontraron 3 factura(s).", output)
@@ -17,7 +19,11 @@ Public Class SendTests
             Assert.True(File.Exists(Path.Combine(w.Attempts(serie, day), "01_request.xml")), serie)
         Next
         Assert.Equal("answered before", w.Answer("DONE").Text)
-        Assert.False(Directory.Exists(w.Attempts("DONE", day)))
+        Assert.False(Directory.Exists(w.Attempts("DONE", day.AddDays(-1))))
+        ' Chained to the record before it: the stand-in accepted the Huella computed with its fingerprint.
+        Assert.Contains($"<sum1:RegistroAnterior><sum1:IDEmisorFactura>B00000000</sum1:IDEmisorFactura><sum1:NumSerieFactura>{w.Tag}DONE</sum1:NumSerieFactura>" &
+                        $"<sum1:FechaExpedicionFactura>{day.AddDays(-1):dd-MM-yyyy}</sum1:FechaExpedicionFactura><sum1:Huella>{New String("A"c, 64)}</sum1:Huella></sum1:RegistroAnterior>",
+                        File.ReadAllText(Path.Combine(w.Attempts("OK", day), "01_request.xml")))
         Assert.True(File.Exists(Path.Combine(w.Dir, "RegistroFacturacionNuevaAlta_Aleatorio.xml")))
 
         ' 1108: the recipient goes, the invoice is resent as F2 and accepted.
