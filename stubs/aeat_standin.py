@@ -7,7 +7,7 @@ answers from the request itself:
   - a recipient NIF whose control character is wrong (NIF, NIE and CIF checks): 1108;
   - an invoice (emitter, series, date) already accepted, sent again without Subsanacion S: 3000;
   - otherwise Correcto, and the invoice is remembered (in memory, for the life of the process).
-Faults come back with HTTP 200, the way EnviarSoapAsync reads them.  Usage: aeat_standin.py [port]"""
+Faults come back with HTTP 500, as SOAP 1.1 sends them.  Usage: aeat_standin.py [port]"""
 import hashlib, re, sys
 import xml.etree.ElementTree as ET
 from http.server import BaseHTTPRequestHandler, ThreadingHTTPServer
@@ -99,7 +99,7 @@ def esc(s):
 class Handler(BaseHTTPRequestHandler):
     def do_POST(self):
         reply = answer(self.rfile.read(int(self.headers.get("Content-Length") or 0))).encode("utf-8")
-        self.send_response(200)
+        self.send_response(500 if b"<env:Fault>" in reply else 200)
         self.send_header("Content-Type", "text/xml; charset=utf-8")
         self.send_header("Content-Length", str(len(reply)))
         self.end_headers()

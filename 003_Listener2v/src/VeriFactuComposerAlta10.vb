@@ -103,10 +103,10 @@ Public Module VeriFactuComposerAlta10
                     facturaSinIdentifDestinatario = "S"
                 End If
             End If
-            ' This check runs after the F1 block above. An F1 whose recipients all lack
-            ' identifiers becomes F2 there, but its list is not empty, so it returns to F1 here
-            ' with the flags set to S/N, not N/S.
-            If tipoFacturaEmitir = "F2" AndAlso d.Destinatarios.Count > 0 Then
+            ' This check runs after the F1 block above. Recipients that all lack identifiers
+            ' count as none, so an F1 downgraded there, or composed again as F2, stays F2.
+            If tipoFacturaEmitir = "F2" AndAlso Not d.Destinatarios _
+                    .All(Function(c) String.IsNullOrEmpty(c.NIF) AndAlso String.IsNullOrEmpty(c.IDOtro)) Then
                 ' Caso B: Excel dice "F2 simplif." pero trae destinatarios
                 '   → ascender a F1 (no cabe simplificada con destinatario).
                 tipoFacturaEmitir = "F1"
@@ -276,8 +276,8 @@ Public Module VeriFactuComposerAlta10
         If lst Is Nothing OrElse lst.Count = 0 Then Return
 
         Dim refTag As String = ""
-        ' The element is created before the group name is checked. For an unknown group name it is
-        ' never appended, and the method returns without output.
+        ' The element is created before the group name is checked and appended only for
+        ' FacturasRectificadas: substituted invoices (F3) carry no TipoRectificativa.
         Dim Elem As XmlElement = doc.CreateElement("sum1", "TipoRectificativa", NS_INF)
 
         '-- Se añade a continuación de TipoFactura ------------------------------
@@ -286,8 +286,6 @@ Public Module VeriFactuComposerAlta10
             parent.AppendChild(Elem)
             refTag = "IDFacturaRectificada"
         ElseIf groupName = "FacturasSustituidas" Then
-            Elem.InnerText = "S"
-            parent.AppendChild(Elem)
             refTag = "IDFacturaSustituida"
         Else
             Return

@@ -284,10 +284,12 @@ Module VerifactuOrchestrator
         End If
 
         Using p = Process.Start(psi)
-            ' Both streams are read to their end before WaitForExit. The 120 s wait below
-            ' therefore only starts after the helper has closed its output.
+            ' Both streams are read to their end before WaitForExit, stderr alongside stdout so
+            ' that neither pipe fills. The 120 s wait below therefore only starts after the
+            ' helper has closed its output.
+            Dim stderrTask = p.StandardError.ReadToEndAsync()
             Dim stdout = p.StandardOutput.ReadToEnd()
-            Dim stderr = p.StandardError.ReadToEnd()
+            Dim stderr = stderrTask.Result
             File.WriteAllText(stdoutFile, stdout, New UTF8Encoding(False))
             File.WriteAllText(stderrFile, stderr, New UTF8Encoding(False))
 
@@ -872,7 +874,8 @@ Module VerifactuOrchestrator
 
                     ' ERRORES HTTP o HTML de AEAT
 
-                    If Not success Then
+                    ' A SOAP fault comes with HTTP 500 and is read below like any other fault.
+                    If Not success AndAlso Not (statusCode = 500 AndAlso respBody.Contains("Fault>")) Then
                         ' Preparamos el cuerpo para devolverlo (y así verlo en la web)
                         Dim html = respBody
                         If html.Length > 400 Then html = html.Substring(0, 400)

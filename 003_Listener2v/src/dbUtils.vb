@@ -410,8 +410,8 @@ LIMIT  @lim OFFSET @ofs;", conn)
         f.FacturasRectificadas.Clear()
         f.FacturasSustituidas.Clear()
 
-        ' The related record is joined on series number alone. One reference can yield several
-        ' rows if that number exists more than once, including for other emitters.
+        ' The related record is joined on series number and this invoice's emitter. One reference
+        ' can yield several rows if the emitter has that number more than once.
         Using cmd As New SQLiteCommand("
 SELECT  registro_facturacion.id_emisor_factura,
         registro_facturacion.num_serie_factura,
@@ -422,10 +422,12 @@ JOIN    factura_ref
       ON factura_ref.id = registro_factura_ref.factura_ref_id
 JOIN    registro_facturacion
       ON registro_facturacion.num_serie_factura = factura_ref.num_serie_factura
+     AND registro_facturacion.id_emisor_factura = @emisor
 WHERE   registro_factura_ref.registro_id = @id;", conn)
 
             ' f.Id must have a value; .Value throws on an empty Guid?.
             cmd.Parameters.Add("@id", DbType.String).Value = f.Id.Value.ToString("D")
+            cmd.Parameters.Add("@emisor", DbType.String).Value = f.IDEmisorFactura
 
             Using rdr = cmd.ExecuteReader()
                 While rdr.Read()
