@@ -11,10 +11,11 @@ Public Class SendTests
                done.ToString("D"), New String("a"c, 64), ok.ToString("D"))
         w.AddInvoice("BADNIF", day, "F1", "12345678A")
         w.AddInvoice("TICKET", day, "F2")
+        w.AddInvoice("NOID", day, "F1", "")
 
         Dim output = w.Run("", "/console")
-        Assert.Contains("Se encontraron 3 factura(s).", output)
-        For Each serie In {"OK", "BADNIF", "TICKET"}
+        Assert.Contains("Se encontraron 4 factura(s).", output)
+        For Each serie In {"OK", "BADNIF", "TICKET", "NOID"}
             Assert.Equal((CType(0L, Long?), "none"), w.Answer(serie))
             Assert.True(File.Exists(Path.Combine(w.Attempts(serie, day), "01_request.xml")), serie)
         Next
@@ -25,6 +26,10 @@ Public Class SendTests
                         $"<sum1:FechaExpedicionFactura>{day.AddDays(-1):dd-MM-yyyy}</sum1:FechaExpedicionFactura><sum1:Huella>{New String("A"c, 64)}</sum1:Huella></sum1:RegistroAnterior>",
                         File.ReadAllText(Path.Combine(w.Attempts("OK", day), "01_request.xml")))
         Assert.True(File.Exists(Path.Combine(w.Dir, "RegistroFacturacionNuevaAlta_Aleatorio.xml")))
+        ' An F1 whose only recipient has neither NIF nor IDOtro goes as F2, without recipients.
+        Dim noId = File.ReadAllText(Path.Combine(w.Attempts("NOID", day), "01_request.xml"))
+        Assert.Contains("<sum1:TipoFactura>F2</sum1:TipoFactura>", noId)
+        Assert.DoesNotContain("Destinatarios", noId)
 
         ' 1108: the recipient goes, the invoice is resent as F2 and accepted.
         Assert.True(File.Exists(Path.Combine(w.Attempts("BADNIF", day), "01_response_1108.xml")))
@@ -76,6 +81,26 @@ Public Class SendTests
         End Using
         Assert.Equal((CType(0L, Long?), "none"), w.Answer("HELPER"))
         Assert.Equal(correcto, File.ReadAllText(Path.Combine(w.Attempts("HELPER", Date.Today), "01_response.xml")))
+
+        ' A helper that fills its error pipe before it answers.
+        w.AddInvoice("NOISY", Date.Today, "F2")
+        w.SenderExe = Path.Combine(w.Dir, "noisy.sh")
+        File.WriteAllText(w.SenderExe, $"#!/bin/sh{vbLf}head -c 200000 /dev/zero >&2{vbLf}exec mono ""{Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AeatHttpSender.exe")}"" ""$@""{vbLf}")
+        Process.Start("chmod", $"+x ""{w.SenderExe}""").WaitForExit()
+        Using server As New ScriptedServer(Nothing, Nothing, ScriptedServer.Http("200 OK", correcto))
+            w.SoapUrl = server.Url
+            w.Run("", "/console")
+        End Using
+        Assert.Equal((CType(0L, Long?), "none"), w.Answer("NOISY"))
+    End Sub
+
+    <Fact>
+    Public Sub SubstituteInvoiceCarriesNoTipoRectificativa()
+        Dim alta As New Listener2v.RegistroFacturacionNuevaAlta With {.TipoFactura = "F3", .IDEmisorFactura = "B00000000", .NumSerieFactura = "S-1"}
+        alta.FacturasSustituidas.Add(New Listener2v.UltimaFacturaRef With {.IDEmisorFactura = "B00000000", .NumSerieFactura = "T-1"})
+        Dim xml = VeriFactuComposerAlta10.BuildDocumentoAlta(alta).OuterXml
+        Assert.Contains("<sum1:TipoFactura>F3</sum1:TipoFactura><sum1:FacturasSustituidas><sum1:IDFacturaSustituida>", xml)
+        Assert.DoesNotContain("TipoRectificativa", xml)
     End Sub
 
     <Fact>

@@ -11,6 +11,7 @@ Public Class Workspace
     Public ReadOnly Tag As String = Guid.NewGuid().ToString("N").Substring(0, 6)
     Public CryptDb As String
     Public SoapUrl As String = If(Environment.GetEnvironmentVariable("VERIFACTU_SOAP_URL"), "http://127.0.0.1:18080/")
+    Public SenderExe As String
 
     Public Sub New(Optional withTables As Boolean = True)
         Directory.CreateDirectory(Home)
@@ -74,13 +75,16 @@ Public Class Workspace
         psi.EnvironmentVariables("HOME") = Home
         psi.EnvironmentVariables("VERIFACTU_SOAP_URL") = SoapUrl
         psi.EnvironmentVariables("VERIFACTU_CRYPT_DB") = CryptDb
+        If SenderExe IsNot Nothing Then psi.EnvironmentVariables("VERIFACTU_SENDER_EXE") = SenderExe
         Using p = Process.Start(psi)
             Dim err = p.StandardError.ReadToEndAsync()
             p.StandardInput.Write(input)
             p.StandardInput.Close()
-            Dim output = p.StandardOutput.ReadToEnd()
-            Assert.True(p.WaitForExit(120000))
-            Return output & err.Result
+            Dim output = p.StandardOutput.ReadToEndAsync()
+            Dim exited = p.WaitForExit(120000)
+            If Not exited Then p.Kill()
+            Assert.True(exited)
+            Return output.Result & err.Result
         End Using
     End Function
 
