@@ -92,12 +92,12 @@ Public Module VeriFactuComposerAlta10
         If tipoFacturaEmitir <> "R5" Then
             If tipoFacturaEmitir = "F1" Then
                 ' F1 sin destinatario identificado → degradar a F2 simplificada
-                Dim hayDestinatarios = d.Destinatarios _
+                Dim sinDestinatarioIdentificado = d.Destinatarios _
                         .All(Function(c) String.IsNullOrEmpty(c.NIF) AndAlso
                                        String.IsNullOrEmpty(c.IDOtro))
                 ' This is True when every recipient lacks both NIF and IDOtro, and also when the
                 ' list is empty, so an F1 with no recipients becomes F2.
-                If hayDestinatarios Then
+                If sinDestinatarioIdentificado Then
                     tipoFacturaEmitir = "F2"
                     facturaSimplificadaArt72_73 = "N"
                     facturaSinIdentifDestinatario = "S"
@@ -107,7 +107,7 @@ Public Module VeriFactuComposerAlta10
             ' count as none, so an F1 downgraded there, or composed again as F2, stays F2.
             If tipoFacturaEmitir = "F2" AndAlso Not d.Destinatarios _
                     .All(Function(c) String.IsNullOrEmpty(c.NIF) AndAlso String.IsNullOrEmpty(c.IDOtro)) Then
-                ' Caso B: Excel dice "F2 simplif." pero trae destinatarios
+                ' Excel dice "F2 simplif." pero trae destinatarios
                 '   → ascender a F1 (no cabe simplificada con destinatario).
                 tipoFacturaEmitir = "F1"
                 facturaSimplificadaArt72_73 = "S"
@@ -262,9 +262,8 @@ Public Module VeriFactuComposerAlta10
         AddTxt(doc, ra, "sum1:TipoHuella", NS_INF, d.TipoHuella)
 
         '-- Generar huella ----------------------------
-        Dim hash As String = utils.GenHuella(d)
         ' Stored back on d so the caller can read the fingerprint that was sent.
-        d.Huella = hash
+        d.Huella = utils.GenHuella(d)
         AddTxt(doc, ra, "sum1:Huella", NS_INF, d.Huella)
     End Sub
 
