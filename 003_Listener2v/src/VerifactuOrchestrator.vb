@@ -729,10 +729,10 @@ Module VerifactuOrchestrator
         ' this process.
         If _cert Is Nothing Then
             Try
-                Dim pwdEnv = Environment.GetEnvironmentVariable("VERIFACTU_CRYPT_DB")
+                Dim cryptDb = Environment.GetEnvironmentVariable("VERIFACTU_CRYPT_DB")
                 Dim emisorNif = utils.SIFData().Item2
                 ' 1) Carga el certificado de la BBDD
-                _cert = CertLoader.LoadClientCertificateFromCryptDb(emisorNif, pwdEnv)
+                _cert = CertLoader.LoadClientCertificateFromCryptDb(emisorNif, cryptDb)
                 If _cert Is Nothing Then
                     Throw New InvalidOperationException($"No se ha podido cargar NINGÚN certificado para el emisor '{emisorNif}' desde crypt.sqlite.")
                 End If
@@ -753,10 +753,10 @@ Module VerifactuOrchestrator
         End If
 
         ' Forzar TLS 1.2 y TLS 1.3 en el handler (si el SO lo soporta)
-        Net.ServicePointManager.SecurityProtocol = CType(15360, Net.SecurityProtocolType) ' TLS1.2 = 3072, TLS1.3 = 12288
+        Net.ServicePointManager.SecurityProtocol = Net.SecurityProtocolType.Tls12 Or Net.SecurityProtocolType.Tls13
 
         Dim handler = New HttpClientHandler With {
-            .SslProtocols = CType(15360, System.Security.Authentication.SslProtocols),
+            .SslProtocols = System.Security.Authentication.SslProtocols.Tls12 Or System.Security.Authentication.SslProtocols.Tls13,
             .ClientCertificateOptions = ClientCertificateOption.Manual
         }
         handler.ClientCertificates.Add(_cert)
@@ -783,9 +783,7 @@ Module VerifactuOrchestrator
             ' Flags
             Dim retrySamePayload As Boolean = False
 
-            Dim totalAttempts As Integer = maxRetries
-
-            For attempt As Integer = 1 To totalAttempts
+            For attempt As Integer = 1 To maxRetries
 
                 ' The loop stops early once a corrected payload comes out identical to the last
                 ' one sent, so the same rejected XML is not sent twice. The only exception is a
@@ -906,9 +904,7 @@ Module VerifactuOrchestrator
                     If bodyTrim.StartsWith("<!DOCTYPE html", StringComparison.OrdinalIgnoreCase) OrElse
                        bodyTrim.StartsWith("<html", StringComparison.OrdinalIgnoreCase) Then
                         ' Error ST2: HTML en lugar de SOAP
-                        Dim codeHtml As String = "8403"
-                        Dim descHtml As String = "La AEAT ha devuelto una página HTML en lugar del XML de respuesta SOAP. Esto suele indicar un error de identificación o de certificado (por ejemplo, error 403 en navegador)."
-                        Return (codeHtml, descHtml)
+                        Return ("8403", "La AEAT ha devuelto una página HTML en lugar del XML de respuesta SOAP. Esto suele indicar un error de identificación o de certificado (por ejemplo, error 403 en navegador).")
                     End If
 
                     ' Caso de SOAP o XML de negocio
@@ -957,10 +953,8 @@ Module VerifactuOrchestrator
                     nsmgr.AddNamespace("tikR", "https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat/tike/cont/ws/RespuestaSuministro.xsd")
 
                     Dim estado As String = doc.SelectSingleNode("//tikR:EstadoRegistro", nsmgr)?.InnerText
-                    Dim cDoc As String = doc.SelectSingleNode("//tikR:CodigoErrorRegistro", nsmgr)?.InnerText
-                    codigoFinal = cDoc
-                    Dim d As String = doc.SelectSingleNode("//tikR:DescripcionErrorRegistro", nsmgr)?.InnerText
-                    descFinal = d
+                    codigoFinal = doc.SelectSingleNode("//tikR:CodigoErrorRegistro", nsmgr)?.InnerText
+                    descFinal = doc.SelectSingleNode("//tikR:DescripcionErrorRegistro", nsmgr)?.InnerText
 
 
                     ' A "Correcto" state overrides any error code found in the same response and
@@ -1010,7 +1004,7 @@ Module VerifactuOrchestrator
                      codigoReintento = 4109 OrElse codigoReintento = 4107 OrElse codigoReintento = 1239 OrElse
                      codigoFinal = "2000")
 
-                    Dim esRechazoEstrucutal As Boolean = (codigoFinal = "3002")
+                    Dim esRechazoEstructural As Boolean = (codigoFinal = "3002")
 
                     If conversionNIFaIDOtro Then
                         ConvertDestinatariosNifToIDOtroModel(alta, "ES", "05")
@@ -1030,7 +1024,7 @@ Module VerifactuOrchestrator
                     alta.FechaHoraGenRegistro = utils.GetNetworkTime()    ' si utilizas la hora de red, aquí. Si utilizas hora local, sustituye
                     ' Subsanacion is "N" only for code 3002 and "S" for every other retried code.
                     ' It is set before GenHuella so the fingerprint sees the final value.
-                    alta.Subsanacion = If(esRechazoEstrucutal, "N", "S")
+                    alta.Subsanacion = If(esRechazoEstructural, "N", "S")
                     alta.Huella = utils.GenHuella(alta)
 
                     ' Regenera XML completo desde el modelo
