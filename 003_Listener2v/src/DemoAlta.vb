@@ -16,19 +16,17 @@ Module DemoAlta
     ''' </summary>
     Public Function GenerarAltaYGuardar(consultedAlta As RegistroFacturacionNuevaAlta, Optional isRandom As Boolean = False) As (Guid, String, RegistroFacturacionNuevaAlta)
 
-        Dim Alta = consultedAlta
-
         ' This runs before the JSON dump, so a failure here stops everything after it.
-        Call utils.MakeXMLFile(Alta)
+        Call utils.MakeXMLFile(consultedAlta)
 
         ' ——— Vuelca a JSON y devuelve XML de operación ———
-        Console.WriteLine(JsonSerializer.Serialize(Alta, New JsonSerializerOptions With {
+        Console.WriteLine(JsonSerializer.Serialize(consultedAlta, New JsonSerializerOptions With {
                                                      .WriteIndented = True
                                                  }))
 
         ' Id defaults to Nothing, so .Value throws InvalidOperationException unless the caller set
         ' it, and by then the XML file has already been written.
-        Return (Alta.Id.Value, VeriFactuComposerAlta10.BuildDocumentoAlta(Alta).OuterXml, Alta)
+        Return (consultedAlta.Id.Value, VeriFactuComposerAlta10.BuildDocumentoAlta(consultedAlta).OuterXml, consultedAlta)
 
     End Function
 

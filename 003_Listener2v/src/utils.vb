@@ -47,7 +47,7 @@ Public Class utils
         ' The fraction is in units of 1/2^32 s, so 0x80000000 gives 500 ms. Both products stay
         ' below 2^43, so ULong cannot overflow here.
         Dim milliseconds As ULong = (seconds * 1000UL) + ((fraction * 1000UL) \ &H100000000UL)
-        Dim networkTime As DateTime = New DateTime(1900, 1, 1).AddMilliseconds(CDbl(CLng(milliseconds)))
+        Dim networkTime As DateTime = New DateTime(1900, 1, 1).AddMilliseconds(CDbl(milliseconds))
         ' The 1900 base has Unspecified kind, which ToLocalTime treats as UTC.
         Return networkTime.ToLocalTime()
     End Function
@@ -118,7 +118,7 @@ Public Class utils
         Return xml
     End Function
 
-    Public Shared Function SIFData() As (Name As String, Nid As String, idAlt As String)
+    Public Shared Function SIFData() As (Name As String, Nif As String, SystemName As String)
         Return ("SIFDEMO", "B00000000", "DEMOSenderNR")
     End Function
 
