@@ -176,7 +176,7 @@ ORDER   BY fecha_expedicion DESC, fecha_hora_gen DESC;", conn)
     ''' <returns>La factura seleccionada o Nothing si se cancela</returns>
     Public Shared Function ConsultasFacturas() As RegistroFacturacionNuevaAlta
 
-        ' Rows per page. It sets LIMIT/OFFSET and the bound on "next".
+        ' Rows per page. It sets LIMIT/OFFSET, the page count and the bound on "next".
         Const pageSize = 10
         Dim pageIndex = 0
 
@@ -206,7 +206,7 @@ WHERE  id_emisor_factura = @emisor;", conn)
 
                 Console.Clear()
                 ' The page count rounds up, e.g. 23 invoices give 3 pages, the last holding 3.
-                Dim totalPaginas As Integer = CInt(Math.Ceiling(totalFacturas / 10))
+                Dim totalPaginas As Integer = CInt(Math.Ceiling(totalFacturas / pageSize))
                 Console.WriteLine($"FACTURAS  (página {pageIndex + 1}/{totalPaginas}, total {totalFacturas})")
                 Console.WriteLine(New String("-"c, 108))
 
@@ -402,7 +402,7 @@ LIMIT  @lim OFFSET @ofs;", conn)
     ''' </summary>
     Private Shared Sub CargarFacturasRelacionadas(conn As SQLiteConnection, f As RegistroFacturacionNuevaAlta)
 
-        ' ①  Solo tiene sentido si la factura origen es R*
+        ' Solo tiene sentido si la factura origen es R*
         If String.IsNullOrEmpty(f.TipoFactura) OrElse
        Not f.TipoFactura.Contains("R") Then Exit Sub
 
@@ -452,7 +452,7 @@ WHERE   registro_factura_ref.registro_id = @id;", conn)
             End Using
         End Using
 
-        ' ③  Si al menos hay una relación, imprime; si no, comunica la ausencia
+        ' Si al menos hay una relación, imprime; si no, comunica la ausencia
         If f.FacturasRectificadas.Any OrElse f.FacturasSustituidas.Any Then
             Console.WriteLine()
             Console.WriteLine("┌─[ FACTURAS RELACIONADAS ]────────────────────────────")
