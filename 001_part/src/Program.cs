@@ -107,8 +107,8 @@ internal static class Program
                     }
                     if (!string.IsNullOrWhiteSpace(bodyPath))
                     {
-                        var p = File.ReadAllText(bodyPath, Encoding.UTF8);
-                        req.Content = new StringContent(p, Encoding.UTF8, "text/xml");
+                        var bodyText = File.ReadAllText(bodyPath, Encoding.UTF8);
+                        req.Content = new StringContent(bodyText, Encoding.UTF8, "text/xml");
                     }
                     var resp = client.SendAsync(req).GetAwaiter().GetResult();
                     var responseBody = resp.Content.ReadAsStringAsync().GetAwaiter().GetResult();
@@ -291,21 +291,21 @@ public static class CertLoader
         }
 
         var unprot = DpapiUnprotect(encrypted);
-        var certStore = X509KeyStorageFlags.Exportable | X509KeyStorageFlags.PersistKeySet;
+        var storageFlags = X509KeyStorageFlags.Exportable | X509KeyStorageFlags.PersistKeySet;
         if (flagsName.Equals("machine", StringComparison.OrdinalIgnoreCase))
         {
-            certStore |= X509KeyStorageFlags.MachineKeySet;
+            storageFlags |= X509KeyStorageFlags.MachineKeySet;
         }
         else if (flagsName.Equals("ephemeral", StringComparison.OrdinalIgnoreCase))
         {
-            certStore = X509KeyStorageFlags.Exportable | X509KeyStorageFlags.EphemeralKeySet;
+            storageFlags = X509KeyStorageFlags.Exportable | X509KeyStorageFlags.EphemeralKeySet;
         }
         else
         {
-            certStore |= X509KeyStorageFlags.UserKeySet;
+            storageFlags |= X509KeyStorageFlags.UserKeySet;
         }
 
-        var cert = new X509Certificate2(unprot, string.Empty, certStore);
+        var cert = new X509Certificate2(unprot, string.Empty, storageFlags);
         if (!cert.HasPrivateKey)
         {
             throw new InvalidOperationException("Certificate has no private key");

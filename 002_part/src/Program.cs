@@ -22,14 +22,14 @@ internal class HttpCertificateProbe
             // interim reply some servers never send.
             ServicePointManager.Expect100Continue = false;
             Console.Error.WriteLine("SecurityProtocol=" + ServicePointManager.SecurityProtocol + " Expect100=" + ServicePointManager.Expect100Continue);
-            var w = (HttpWebRequest)WebRequest.Create(url);
-            w.Method = method;
-            w.UserAgent = "Mozilla/5.0";
-            w.Accept = "text/xml, application/xml, */*";
-            w.ContentType = "text/xml; charset=utf-8";
-            w.KeepAlive = false;
-            w.Timeout = 30000;
-            w.ReadWriteTimeout = 30000;
+            var request = (HttpWebRequest)WebRequest.Create(url);
+            request.Method = method;
+            request.UserAgent = "Mozilla/5.0";
+            request.Accept = "text/xml, application/xml, */*";
+            request.ContentType = "text/xml; charset=utf-8";
+            request.KeepAlive = false;
+            request.Timeout = 30000;
+            request.ReadWriteTimeout = 30000;
             if (!string.IsNullOrWhiteSpace(thumb))
             {
                 X509Certificate2 picked = null;
@@ -57,15 +57,15 @@ internal class HttpCertificateProbe
                 {
                     throw new Exception("cert not found");
                 }
-                w.ClientCertificates.Add(picked);
+                request.ClientCertificates.Add(picked);
             }
             if (method == "POST")
             {
                 var b = Encoding.UTF8.GetBytes("<dummy />");
                 // ContentLength must be set before GetRequestStream, otherwise the request cannot
                 // fix its length.
-                w.ContentLength = b.Length;
-                using (var rs = w.GetRequestStream())
+                request.ContentLength = b.Length;
+                using (var rs = request.GetRequestStream())
                 {
                     rs.Write(b, 0, b.Length);
                 }
@@ -73,7 +73,7 @@ internal class HttpCertificateProbe
             HttpWebResponse resp = null;
             try
             {
-                resp = (HttpWebResponse)w.GetResponse();
+                resp = (HttpWebResponse)request.GetResponse();
             }
             catch (WebException e) when (e.Response is HttpWebResponse hr)
             {
@@ -85,24 +85,24 @@ internal class HttpCertificateProbe
             {
                 using (var r = new StreamReader(resp.GetResponseStream(), Encoding.UTF8))
                 {
-                    var x = r.ReadToEnd();
+                    var body = r.ReadToEnd();
                     Console.WriteLine("STATUS=" + (int)resp.StatusCode + " URI=" + resp.ResponseUri);
                     // The body is cut to at most 400 characters and line breaks become spaces so
                     // it prints on one line.
-                    Console.WriteLine(x.Substring(0, Math.Min(400, x.Length)).Replace('\n', ' ').Replace('\r', ' '));
+                    Console.WriteLine(body.Substring(0, Math.Min(400, body.Length)).Replace('\n', ' ').Replace('\r', ' '));
                 }
             }
             return 0;
         }
         catch (Exception e)
         {
-            var x = e;
+            var current = e;
             // Walks the whole InnerException chain, since TLS and certificate failures often
             // surface only in an inner exception.
-            while (x != null)
+            while (current != null)
             {
-                Console.Error.WriteLine(x.GetType().FullName + ": " + x.Message);
-                x = x.InnerException;
+                Console.Error.WriteLine(current.GetType().FullName + ": " + current.Message);
+                current = current.InnerException;
             }
             // Exit code 1 signals any failure; an HTTP error status still returns 0.
             return 1;
