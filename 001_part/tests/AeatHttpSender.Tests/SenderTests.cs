@@ -8,7 +8,7 @@ using System.Text;
 using System.Threading.Tasks;
 using Xunit;
 
-/// <summary>A1 and A2: AeatHttpSender.exe run as a process, the way Listener2v starts it.</summary>
+/// <summary>AeatHttpSender.exe run as a process, the way Listener2v starts it.</summary>
 public class SenderTests
 {
     private static readonly string Exe = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "AeatHttpSender.exe");

@@ -7,7 +7,7 @@ using System.Text;
 using System.Threading.Tasks;
 using Xunit;
 
-/// <summary>P1: HttpCertificateProbe run as a process, with its certificate in Mono's store.</summary>
+/// <summary>HttpCertificateProbe run as a process, with its certificate in Mono's store.</summary>
 public class ProbeTests
 {
     private static (int Code, string Out, string Err) Run(string home, string file, string args)

@@ -2,7 +2,7 @@ Imports System.Xml.Linq
 Imports System.Xml.Serialization
 Imports Listener2v.SistemaFacturacionService
 
-''' <summary>L7: the AEAT consultation types read and write a RespuestaConsultaFactuSistemaFacturacion.</summary>
+''' <summary>The AEAT consultation types read and write a RespuestaConsultaFactuSistemaFacturacion.</summary>
 Public Class ConsultaXmlTests
     Private Const WS = "https://www2.agenciatributaria.gob.es/static_files/common/internet/dep/aplicaciones/es/aeat/tike/cont/ws/"
 

@@ -1,6 +1,6 @@
 Imports System.Text.RegularExpressions
 
-''' <summary>L5: Listener2v.exe /console /consultas browses the emitter's invoices from the console.</summary>
+''' <summary>Listener2v.exe /console /consultas browses the emitter's invoices from the console.</summary>
 Public Class ConsultasTests
 
     Private ReadOnly w As New Workspace()

@@ -1,4 +1,4 @@
-''' <summary>L4: Listener2v.exe /console /export writes every answered invoice as XML.</summary>
+''' <summary>Listener2v.exe /console /export writes every answered invoice as XML.</summary>
 Public Class ExportTests
 
     <Fact>

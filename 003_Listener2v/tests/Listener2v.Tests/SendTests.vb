@@ -1,4 +1,4 @@
-''' <summary>L1, L2 and L3: Listener2v.exe /console sends the pending invoices and stores the answers.</summary>
+''' <summary>Listener2v.exe /console sends the pending invoices and stores the answers.</summary>
 Public Class SendTests
 
     <Fact>

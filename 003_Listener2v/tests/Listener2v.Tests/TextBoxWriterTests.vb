@@ -1,7 +1,7 @@
 Imports System.Threading
 Imports System.Windows.Forms
 
-''' <summary>L6: Console text shows in a TextBox through utils.TextBoxWriter (needs an X display).</summary>
+''' <summary>Console text shows in a TextBox through utils.TextBoxWriter (needs an X display).</summary>
 Public Class TextBoxWriterTests
 
     <Fact>
