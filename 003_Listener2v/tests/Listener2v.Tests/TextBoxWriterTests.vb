@@ -1,7 +1,11 @@
 Imports System.Threading
 Imports System.Windows.Forms
 
-''' <summary>Console text shows in a TextBox through utils.TextBoxWriter (needs an X display).</summary>
+''' <summary>
+''' Console text shows in a TextBox through utils.TextBoxWriter (needs an X display). It runs alone:
+''' Console.Out is shared by the whole test process.
+''' </summary>
+<CollectionDefinition("Console", DisableParallelization:=True), Collection("Console")>
 Public Class TextBoxWriterTests
 
     <Fact>
